@@ -10,6 +10,9 @@ Imports System.Windows.Forms
 ''' </summary>
 Public Interface IViewClickObject
 
+    ''' Set by ViewClickObjectList.Add and Insert; the viewport hands it to IViewClickHandle.DoHandle.
+    Property ID() As String
+
     ''' 新增 ID 至 ClickList.
     Sub AddClickList(ByVal ID As String)
 

@@ -1,7 +1,7 @@
 Imports System
 ''' 本類別提供當使用者於文字框中鍵入 Enter 與 Escape 鍵之事
 ''' 件處理。
-Public Class ViewClickEventArgs : Inherits EventArgs
+Partial Public Class ViewClickEventArgs : Inherits EventArgs
     Private _Sender As String
     Public Sub New(ByVal Sender As String)
         _Sender = Sender

@@ -4,7 +4,7 @@ Imports System.ComponentModel
 Imports System.Windows.Forms
 Imports UtilCSharp
 
-Public Class ViewClickEventArgs
+Partial Public Class ViewClickEventArgs
     Inherits EventArgs
     Private _Cancel As Boolean = False
     Private _Value As String

@@ -301,7 +301,7 @@ End Class
             End Set
         End Property
         '___________________________________________________________________________________
-        Public Property ID() As String
+        Public Property ID() As String Implements IViewClickObject.ID
             Get
                 Return _ID
             End Get
@@ -600,7 +600,7 @@ Public Class vp_Arrow
             End Set
         End Property
         '___________________________________________________________________________________
-        Public Property ID() As String
+        Public Property ID() As String Implements IViewClickObject.ID
             Get
                 Return _ID
             End Get

@@ -100,7 +100,7 @@ Public Class vp_LineLoad
             _Enabled = Value
         End Set
     End Property
-    Public Property ID() As String
+    Public Property ID() As String Implements IViewClickObject.ID
         Get
             Return _ID
         End Get
