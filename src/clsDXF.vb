@@ -61,7 +61,7 @@ Public Class clsDXF
     ''' Call only after DXF_Start with Kennung 1. Each variable ends with "9" for the next name. The
     ''' closing "0" leaves the file ready for the SECTION that DXF_Layer writes.
     ''' </summary>
-    Public Sub DXF_Limiten(ByVal MinX As Single, ByVal MaxX As Single, ByVal MinY As Single, ByVal MaxY As Single)
+    Public Sub DXF_Limiten(ByVal MinX As Single, ByVal MinY As Single, ByVal MaxX As Single, ByVal MaxY As Single)
 
         PrintLine(m_FileNum, "$EXTMIN")
         PrintLine(m_FileNum, "10")
@@ -110,6 +110,7 @@ Public Class clsDXF
     ''' opens ENTITIES. Entities follow, and the file ends with DXF_Close.
     ''' </summary>
     Public Sub DXF_Layer(ByVal NewLayer As String)
+        DXF_LayerName = NewLayer
         PrintLine(m_FileNum, "SECTION")
         PrintLine(m_FileNum, "2")
         PrintLine(m_FileNum, "TABLES")
