@@ -513,13 +513,13 @@ End Class
                     ByVal StartAngle As Double, ByVal EndAngle As Double)
         mMPoint.X = X : mMPoint.Y = Y : _Radius = r : _StartAngle = StartAngle
         _EndAngle = EndAngle
-        mStartAnglePoint = New vp_Point(X + r, 0D)
+        mStartAnglePoint = New vp_Point(X + r, Y)
         Geo.DrivePoint_DEG(mStartAnglePoint, mMPoint, StartAngle)
-        mMidAnglePoint = New vp_Point(X + r, 0D)
+        mMidAnglePoint = New vp_Point(X + r, Y)
         ' The mid point at the average angle gives SetBounds a third point on the arc between
         ' its ends.
         Geo.DrivePoint_DEG(mMidAnglePoint, mMPoint, (StartAngle + EndAngle) / 2)
-        mEndAnglePoint = New vp_Point(X + r, 0D)
+        mEndAnglePoint = New vp_Point(X + r, Y)
         Geo.DrivePoint_DEG(mEndAnglePoint, mMPoint, EndAngle)
         SetMinMax()
     End Sub
@@ -605,7 +605,7 @@ End Class
         minY = Math.Min(minY, mEndAnglePoint.Y)
         maxY = Math.Max(maxY, mEndAnglePoint.Y)
         _Bounds.X = CSng(minX)
-        _Bounds.Y = CSng(minY - _Radius)
+        _Bounds.Y = CSng(minY)
         _Bounds.Height = CSng(maxY - minY)
         _Bounds.Width = CSng(maxX - minX)
     End Sub

@@ -414,15 +414,15 @@ End Class
             _DL_Typ = Typ
             _DL_TextAlign = TextAlign
             '____Linien zeichnen_____________________________________________________________
-            Linie(0).SetValue(P0.X + BaseDistance + ML_Abst, 0, P0.X + BaseDistance + ML_Abst + ML_lo + ML_lu, 0)
+            Linie(0).SetValue(P0.X + BaseDistance + ML_Abst, P0.Y, P0.X + BaseDistance + ML_Abst + ML_lo + ML_lu, P0.Y)
             Linie(0).Drive(P0, Kw)
-            Linie(1).SetValue(P0.X + BaseDistance + ML_Abst, 0, P0.X + BaseDistance + ML_Abst + ML_lo + ML_lu, 0)
+            Linie(1).SetValue(P0.X + BaseDistance + ML_Abst, P0.Y, P0.X + BaseDistance + ML_Abst + ML_lo + ML_lu, P0.Y)
             Linie(1).Drive(P0, EW)
             ' The tick runs diagonally through the point ML_lo beyond the start of the extension
             ' line, reaching ML_ls/2 in x and y to each side.
-            Linie(2).SetValue(P0.X + BaseDistance + ML_Abst + ML_lo - ML_ls / 2, ML_ls / 2, P0.X + BaseDistance + ML_Abst + ML_lo + ML_ls / 2, -ML_ls / 2)
+            Linie(2).SetValue(P0.X + BaseDistance + ML_Abst + ML_lo - ML_ls / 2, P0.Y + ML_ls / 2, P0.X + BaseDistance + ML_Abst + ML_lo + ML_ls / 2, P0.Y - ML_ls / 2)
             Linie(2).Drive(P0, Kw)
-            Linie(3).SetValue(P0.X + BaseDistance + ML_Abst + ML_lo - ML_ls / 2, ML_ls / 2, P0.X + BaseDistance + ML_Abst + ML_lo + ML_ls / 2, -ML_ls / 2)
+            Linie(3).SetValue(P0.X + BaseDistance + ML_Abst + ML_lo - ML_ls / 2, P0.Y + ML_ls / 2, P0.X + BaseDistance + ML_Abst + ML_lo + ML_ls / 2, P0.Y - ML_ls / 2)
             Linie(3).Drive(P0, EW)
             Dim dist As Double = BaseDistance + ML_Abst + ML_lo
             ' Arc extension in degrees for an arc length of ML_lu at radius dist. For example,
@@ -438,7 +438,7 @@ End Class
             '
             '____Punkte der Darstellung und Text____________________________________________________________
             TextPunkt.X = P0.X + BaseDistance + ML_Abst + ML_lo + ML_AbMt
-            TextPunkt.Y = 0
+            TextPunkt.Y = P0.Y
             ' The text sits on the bisector; with -10 and 10 that is 0 degrees.
             TextWinkel = (EW + Kw) / 2
             Geo.DrivePoint_DEG(TextPunkt, New PointF(P0.X, P0.Y), TextWinkel)
