@@ -87,7 +87,15 @@ Public Class vp_LineLoad
     End Sub
     Public Function CheckClick(ByVal e As System.Windows.Forms.MouseEventArgs) As Boolean Implements IViewClickObject.CheckClick
         If _Enabled And Visible Then
-            Return False
+            ' The frame as last drawn, turned with Angle, is the area that counts for a click.
+            Dim Pt(_Poly.Count - 1) As PointF
+            For i As Integer = 0 To _Poly.Count - 1
+                Pt(i) = New PointF(_Poly(i).XDraw, _Poly(i).YDraw)
+            Next
+            Using Frame As New Drawing2D.GraphicsPath
+                Frame.AddPolygon(Pt)
+                Return Frame.IsVisible(e.X, e.Y)
+            End Using
         Else
             Return False
         End If

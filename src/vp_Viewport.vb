@@ -476,7 +476,6 @@ Public Class vp_Viewport
     Public Sub SetPictureControls(ByVal VPCover As PictureBox, Optional ByVal VPUnderCover As Bitmap = Nothing)
         m_Cover = VPCover
         m_UnderCover = VPUnderCover
-        AddHandler m_Cover.KeyDown, AddressOf m_Cover_KeyDown
     End Sub
 
     Public Sub Escape()
