@@ -55,9 +55,10 @@ End Class
         Viewport.TransformPoint(mStartPoint)
         Viewport.TransformPoint(mEndPoint)
         Dim Rect As New Drawing.RectangleF
-        Rect.Width = CSng(mEndPoint.XDraw - mStartPoint.XDraw)
-        Rect.Height = CSng(mEndPoint.YDraw - mStartPoint.YDraw)
-        Rect.X = CSng(mStartPoint.XDraw) : Rect.Y = CSng(mStartPoint.YDraw)
+        ' Min and Abs draw the same rectangle after Drive or Mirror has swapped the corners.
+        Rect.Width = CSng(Math.Abs(mEndPoint.XDraw - mStartPoint.XDraw))
+        Rect.Height = CSng(Math.Abs(mEndPoint.YDraw - mStartPoint.YDraw))
+        Rect.X = CSng(Math.Min(mStartPoint.XDraw, mEndPoint.XDraw)) : Rect.Y = CSng(Math.Min(mStartPoint.YDraw, mEndPoint.YDraw))
         objG.FillRectangle(BrushSolid, Rect)
         objG.DrawRectangle(GPen, Rect.X, Rect.Y, Rect.Width, Rect.Height)
         ' Pens and brushes hold GDI handles, so they are released after every draw.
@@ -516,9 +517,9 @@ End Class
         mStartAnglePoint = New vp_Point(X + r, Y)
         Geo.DrivePoint_DEG(mStartAnglePoint, mMPoint, StartAngle)
         mMidAnglePoint = New vp_Point(X + r, Y)
-        ' The mid point at the average angle gives SetBounds a third point on the arc between
-        ' its ends.
-        Geo.DrivePoint_DEG(mMidAnglePoint, mMPoint, (StartAngle + EndAngle) / 2)
+        ' The mid point halfway round the arc gives SetBounds a third point on the arc between
+        ' its ends; an end below the start runs through 0, so its mid point is turned by 180.
+        Geo.DrivePoint_DEG(mMidAnglePoint, mMPoint, (StartAngle + EndAngle) / 2 + If(EndAngle < StartAngle, 180.0, 0.0))
         mEndAnglePoint = New vp_Point(X + r, Y)
         Geo.DrivePoint_DEG(mEndAnglePoint, mMPoint, EndAngle)
         SetMinMax()
@@ -581,6 +582,8 @@ End Class
         Geo.Mirror(mStartAnglePoint, BasisPoint, Angle)
         Geo.Mirror(mMidAnglePoint, BasisPoint, Angle)
         Geo.Mirror(mEndAnglePoint, BasisPoint, Angle)
+        ' A mirror reverses the sense of the arc, so start and end change roles.
+        Dim Swap As vp_Point = mStartAnglePoint : mStartAnglePoint = mEndAnglePoint : mEndAnglePoint = Swap
         SetMinMax()
     End Sub
 
@@ -614,25 +617,31 @@ End Class
         Viewport.MinMaxXY(mStartAnglePoint) : Viewport.MinMaxXY(mMidAnglePoint)
         Viewport.MinMaxXY(mEndAnglePoint)
         Dim TP As New vp_Point(0.0R, 0.0R)
-        ' An arc's extent can reach past its three stored points. When the stored angle range
-        ' crosses 0, 90, 180 or 270 degrees, the matching extreme point of the full circle is
-        ' fed to the viewport extents. TP is reused for each test.
-        If _StartAngle <= 0.0 And _EndAngle > 0.0 Then
+        ' An arc's extent can reach past its three stored points. When the arc as drawn, from
+        ' the start point's angle S in [0, 360) counter-clockwise to E below S + 360, crosses 0,
+        ' 90, 180 or 270 degrees, the matching extreme point of the full circle is fed to the
+        ' viewport extents. TP is reused for each test.
+        Dim S As Double = Math.Atan2(mStartAnglePoint.Y - mMPoint.Y, mStartAnglePoint.X - mMPoint.X) * 180.0 / Math.PI
+        Dim E As Double = Math.Atan2(mEndAnglePoint.Y - mMPoint.Y, mEndAnglePoint.X - mMPoint.X) * 180.0 / Math.PI
+        If S < 0.0 Then S += 360.0
+        If E < 0.0 Then E += 360.0
+        If E < S Then E += 360.0
+        If (S <= 0.0 And E > 0.0) Or E > 360.0 Then
             TP.X = mMPoint.X + _Radius
             TP.Y = mMPoint.Y
             Viewport.MinMaxXY(TP)
         End If
-        If _StartAngle <= 90.0 And _EndAngle > 90.0 Then
+        If (S <= 90.0 And E > 90.0) Or E > 450.0 Then
             TP.X = mMPoint.X
             TP.Y = mMPoint.Y + _Radius
             Viewport.MinMaxXY(TP)
         End If
-        If _StartAngle <= 180.0 And _EndAngle > 180.0 Then
+        If (S <= 180.0 And E > 180.0) Or E > 540.0 Then
             TP.X = mMPoint.X - _Radius
             TP.Y = mMPoint.Y
             Viewport.MinMaxXY(TP)
         End If
-        If _StartAngle <= 270.0 And _EndAngle > 270.0 Then
+        If (S <= 270.0 And E > 270.0) Or E > 630.0 Then
             TP.X = mMPoint.X
             TP.Y = mMPoint.Y - _Radius
             Viewport.MinMaxXY(TP)
@@ -753,6 +762,7 @@ End Class
         For i As Integer = 0 To m_ObjList.Count - 1
             m_ObjList.Item(i).Drive(DrivePoint, Angle)
         Next
+        SetMinMax()
     End Sub
 
     Public Overrides Function Clone() As vp_ViewBase
@@ -771,6 +781,7 @@ End Class
         For i As Integer = 0 To m_ObjList.Count - 1
             m_ObjList.Item(i).Mirror(BasisPoint, Angle)
         Next
+        SetMinMax()
     End Sub
 
     Public Overrides Sub Reset()

@@ -292,6 +292,12 @@ End Class
             If SX Then _DLText.Angle = TextWinkel
         End Sub
         '_______________________________________________________________________________________
+        Public Overrides Sub Drive(ByVal DrivePoint As vp_Point, ByVal Angle As Double)
+            MyBase.Drive(DrivePoint, Angle)
+            ' The stored text angle turns with the text, so Draw restores the turned angle.
+            TextWinkel += Angle * Math.PI / 180
+        End Sub
+        '_______________________________________________________________________________________
         Public Property Enabled() As Boolean
             Get
                 Return _Enabled

@@ -108,6 +108,15 @@ Public Class DrawingTests
         Assert.True(S.Ink(S.Screen(500 + 300 * Math.Sqrt(0.5), 500 + 300 * Math.Sqrt(0.5)).X, S.Screen(0, 500 + 300 * Math.Sqrt(0.5)).Y))
     End Sub
 
+    <Fact> Public Sub ArcEndingBelowItsStartRunsThroughZeroAndIsFitted()
+        Dim S As New Scene
+        Dim A As New vp_Arc(S.VP) : A.SetValue(0, 0, 60, 90, 0) : S.Pic.Add(A)
+        S.Show()
+        Assert.Equal(-60, S.VP.Min.X, 3) : Assert.Equal(-60, S.VP.Min.Y, 3)
+        Dim P As PointF = S.Screen(-60 * Math.Sqrt(0.5), -60 * Math.Sqrt(0.5))
+        Assert.True(S.Ink(P.X, P.Y))
+    End Sub
+
     <Fact> Public Sub ArrowShowsItsNumbersPointsBackWhenNegativeAndHidesAtZero()
         Dim S As New Scene
         Dim Forward As New vp_Arrow(S.VP) : S.Pic.Add(Forward) : Forward.SetValue(0, 0, 500, 90, "F", 2.5, 3)

@@ -23,6 +23,7 @@ Public Class EditTests
         Assert.Equal(New RectangleF(1, 1, 10, 10), Part.Bounds)
         Part.Drive(New vp_Point(1, 1), 180)
         Assert.Equal(-9, A.EndPoint.Y, 6) : Assert.Equal(-9, B.EndPoint.X, 6)
+        Assert.Equal(New RectangleF(-9, -9, 10, 10), Part.Bounds)
         Part.Mirror(New vp_Point(0, 0), 0)
         Assert.Equal(9, A.EndPoint.Y, 6)
         Assert.Equal(2, CType(Part.Clone(), vp_PartPicture).Collection.Count)
@@ -33,6 +34,32 @@ Public Class EditTests
         Assert.Equal(95, L.StartPoint.X, 4) : Assert.Equal(99, A.StartPoint.X, 6)
         S.Pic.Drive(New vp_Point(0, 0), 180)
         Assert.Equal(-99, A.StartPoint.X, 6)
+    End Sub
+
+    <Fact> Public Sub TurnedAndMirroredObjectsAreDrawnAndMeasuredAsTheyStand()
+        Dim S As New Scene
+        ' A mirror reverses an arc's sense: the quarter from 90 to 180 mirrored at its upright
+        ' runs from 0 to 90.
+        Dim A As New vp_Arc(S.VP) : A.SetValue(0, 0, 20, 0, 90) : S.Pic.Add(A)
+        A.Move(10, 10) : A.Drive(New vp_Point(10, 10), 90) : A.Mirror(New vp_Point(10, 10), 90)
+        Dim Arc = ExportDxf(S.Pic).Single()
+        Assert.Equal(0, Num(Arc("50")), 3) : Assert.Equal(90, Num(Arc("51")), 3)
+        ' Turned by 180, the arc from 10 to 120 spans 190 to 300, through the bottom of its circle.
+        A.SetValue(0, 0, 20, 10, 120) : A.Drive(New vp_Point(0, 0), 180)
+        S.Pic.Reset()
+        Assert.Equal(-20, S.VP.Min.Y, 3) : Assert.Equal(-20 * Math.Sin(Math.PI / 18), S.VP.Max.Y, 3)
+        Dim R As New vp_Rectangle(S.VP) : R.SetValue(20, -50, 50, -30) : R.FillColor = Color.Red : S.Pic.Add(R)
+        R.Mirror(New vp_Point(0, -40), 0)
+        S.Show()
+        Dim Middle As PointF = S.Screen(35, -40)
+        Assert.Equal(Color.Red.ToArgb, S.Bmp.GetPixel(CInt(Middle.X), CInt(Middle.Y)).ToArgb)
+
+        ' An upright dimension shown too small for its text, turned by 90: its text turns too.
+        Dim Small As New Scene
+        Dim D As New vp_Dimensional_Line(Small.VP) : Small.Pic.Add(D) : D.SetValue(0, 0, 0, 1000, "")
+        Small.VP.MinMaxXY(New vp_Point(100000, 0))
+        D.Drive(New vp_Point(0, 0), 90) : Small.Show()
+        Assert.Equal(Math.PI, CType(D.Collection(0), vp_Text).Angle, 6)
     End Sub
 
     <Fact> Public Sub VisibleResetAndClearDecideWhatIsDrawnAndMeasured()
