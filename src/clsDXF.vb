@@ -249,9 +249,9 @@ Public Class clsDXF
         Temp = (Winkel * Math.PI) / 180
 
         If UCase(Kennung) = "X" Then
-            Rotation = P0x - ((P0x - Px) * Math.Cos(Temp)) - ((P0y - Py) * Math.Sin(Temp))
+            Rotation = P0x - ((P0x - Px) * Math.Cos(Temp)) + ((P0y - Py) * Math.Sin(Temp))
         Else
-            Rotation = P0y - ((P0x - Px) * Math.Sin(Temp)) + ((P0y - Py) * Math.Cos(Temp))
+            Rotation = P0y - ((P0x - Px) * Math.Sin(Temp)) - ((P0y - Py) * Math.Cos(Temp))
         End If
 
     End Function
@@ -311,7 +311,7 @@ Public Class clsDXF
         ' 0.
         If Winkel > 0.01 Then
             PrintLine(m_FileNum, "50")
-            PrintLine(m_FileNum, Winkel)
+            PrintLine(m_FileNum, Str(Winkel))
         End If
         PrintLine(m_FileNum, "0")
     End Sub
@@ -465,9 +465,10 @@ Public Class clsDXF
         For Pix = 1 To 13
             Dim TX As Double = X(Pix)
 
-            ' Rotates each construction point about P1 by the edge angle, using the same formula
-            ' as Rotation. TX keeps the unrotated X because X(Pix) is overwritten before Y(Pix) is
-            ' computed from it.
+            ' Mirrors each construction point's offset from P1 in Y and turns it about P1 by the
+            ' edge angle, so the dimension laid out above the edge lands on its right-hand side.
+            ' TX keeps the unrotated X because X(Pix) is overwritten before Y(Pix) is computed from
+            ' it.
             X(Pix) = P1x - ((P1x - X(Pix)) * Math.Cos(Winkel)) - ((P1y - Y(Pix)) * Math.Sin(Winkel))
             Y(Pix) = P1y - ((P1x - TX) * Math.Sin(Winkel)) + ((P1y - Y(Pix)) * Math.Cos(Winkel))
         Next
@@ -479,9 +480,9 @@ Public Class clsDXF
         DXF_Line(DXF_LayerName, 0, X(10), Y(10), X(12), Y(12))
 
         If ((Winkel >= (-4.7123889) And Winkel < (-1.5708)) Or (Winkel <= 4.7123889 And Winkel > 1.5708)) Then
-            DXF_Text(DXF_LayerName, 0, X(13), Y(13), DXF_BemassHohe * ML_Fakt, 1, ((180 - ((Winkel * 180) / Math.PI))), mText)
+            DXF_Text(DXF_LayerName, 0, X(13), Y(13), DXF_BemassHohe * ML_Fakt, 1, ((Winkel * 180) / Math.PI) + 180, mText)
         Else
-            DXF_Text(DXF_LayerName, 0, X(13), Y(13), DXF_BemassHohe * ML_Fakt, 1, ((Winkel * 180) / Math.PI), mText)
+            DXF_Text(DXF_LayerName, 0, X(13), Y(13), DXF_BemassHohe * ML_Fakt, 1, ((Winkel * 180) / Math.PI + 360) Mod 360, mText)
         End If
 
     End Sub

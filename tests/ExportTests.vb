@@ -42,6 +42,26 @@ Public Class ExportTests
         Assert.Equal("10", Entities.Single(Function(E) E("0") = "TEXT")("1"))
     End Sub
 
+    <Fact> Public Sub TextAnglesFollowTheEdgeAndAreWrittenWithAPointInAnyCulture()
+        Dim FileName As String = IO.Path.GetTempFileName()
+        Dim Culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("de-DE")
+        Try
+            clsDXF.Obj.DXF_Start(FileName, 1)
+            clsDXF.Obj.DXF_Limiten(-10, -10, 10, 10)
+            clsDXF.Obj.DXF_Layer("L")
+            clsDXF.Obj.DXF_Maßlinie(1, 0, 0, -10, 10, "left")
+            clsDXF.Obj.DXF_Maßlinie(1, 0, 0, 10, -10, "down")
+            clsDXF.Obj.DXF_Text("L", 0, 0, 0, 1, 0, 22.5, "t")
+            clsDXF.Obj.DXF_Close()
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = Culture
+        End Try
+
+        Dim Angles = DxfEntities(FileName).Where(Function(E) E("0") = "TEXT").Select(Function(E) If(E.ContainsKey("50"), E("50"), "none")).ToArray()
+        Assert.Equal(New String() {"315", "315", "22.5"}, Angles)
+    End Sub
+
     <Fact> Public Sub WritersDrawRectanglesPointsAndArcs()
         Dim FileName As String = IO.Path.GetTempFileName()
         clsDXF.Obj.DXF_Start(FileName, 0)
@@ -59,6 +79,8 @@ Public Class ExportTests
         Assert.Equal(New String() {"ARC", "30", "60"}, {Entities(5)("0"), Entities(5)("50"), Entities(5)("51")})
         Assert.Equal(0, clsDXF.Obj.Rotation(0, 0, 1, 0, 90, "x"), 6)
         Assert.Equal(1, clsDXF.Obj.Rotation(0, 0, 1, 0, 90, "Y"), 6)
+        Assert.Equal(1, clsDXF.Obj.Rotation(0, 0, 0, 1, 0, "Y"), 6)
+        Assert.Equal(0, clsDXF.Obj.Rotation(2, 3, 2, 5, 90, "X"), 6)
     End Sub
 
     <Fact> Public Sub SavesTheDrawingAsGifOrInTheGivenFormat()
