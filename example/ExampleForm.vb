@@ -30,6 +30,7 @@ Public Class ExampleForm
 
         VP.ViewClickHandle = Me
         VP.Enabled = True
+        Pic.Reset()
         Pic.Size(0, 0, Box.Width, Box.Height, True)
     End Sub
 

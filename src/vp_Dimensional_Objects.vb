@@ -144,9 +144,10 @@ End Class
             '____Winkel tw_1 des Textes___________________________________________________________
             TextWinkel = Atan2(EY - AY, EX - AX)
             If TextWinkel < 0 Then TextWinkel = TextWinkel + 2 * PI
-            ' Angles from 180 to 270 degrees are turned by 180 so the text does not stand on its
-            ' head, e.g. 225 becomes 45. Other angles stay as they are.
-            If TextWinkel >= PI And TextWinkel <= 3 * PI / 2 Then TextWinkel = TextWinkel - PI
+            ' Angles over 90 up to 270 degrees, where the text's offset is reversed below, are
+            ' turned by 180 so the text does not stand on its head, e.g. 135 becomes -45 and 225
+            ' becomes 45. Other angles stay as they are.
+            If TextWinkel > PI / 2 And TextWinkel <= 3 * PI / 2 Then TextWinkel = TextWinkel - PI
             '____Number = Länge von Punkt1 nach Punkt2_____________________________________________
             l = (((EX - AX) ^ 2 + (EY - AY) ^ 2) ^ 0.5)
             ' Decimals follow the secondary unit: none for mm, one for cm, two for m. Any other

@@ -270,7 +270,7 @@ Public NotInheritable Class vp_Text
         If _DirectionAlignment <> DirectionTextAlign.LeftToRight Then SwapHorizontalVerticalAlignment()
 
         ' draw the text with the correct brush
-        g.DrawString(_Text, _Font, New SolidBrush(_Color), layoutRectangle)
+        g.DrawString(_Text, _Font, New SolidBrush(Viewport.ConvertColor(_Color)), layoutRectangle)
 
         ' and remember to restore the state of the graphics transform object
         g.Restore(State)

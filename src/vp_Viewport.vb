@@ -913,16 +913,18 @@ Public Class vp_Viewport
 
     Private Sub m_Cover_Resize(ByVal sender As Object, ByVal e As System.EventArgs) Handles m_Cover.Resize
         ' At zoom 1 the layout is redone from scratch at origin 0,0. Otherwise the zoom is
-        ' recomputed so m_GlobalScale stays the same at the new size, and the base is moved so the
-        ' centre mM0_graf stays put.
+        ' recomputed from the current view so m_GlobalScale stays the same at the new size, the
+        ' base is moved so the centre mM0_graf stays put, and the drawing is redrawn.
         If Math.Abs(m_ZoomValue - 1) < 0.0001 Then
             Size(0, 0, m_Cover.Width, m_Cover.Height, True)
         Else
             m_Width = m_Cover.Width
             m_Height = m_Cover.Height
-            m_ZoomValue = Math.Max(m_GlobalScale * (m_Max.X - m_Min.X) / (m_Width - 2 * m_Margin.X), m_GlobalScale * (m_Max.Y - m_Min.Y) / (m_Height - 2 * m_Margin.Y))
+            m_ZoomValue = Math.Max(m_GlobalScale * (_CurrentView.Max.X - _CurrentView.Min.X) / (m_Width - 2 * _CurrentView.Margin.X), m_GlobalScale * (_CurrentView.Max.Y - _CurrentView.Min.Y) / (m_Height - 2 * _CurrentView.Margin.Y))
             m_Base.X = CSng(mM0_graf.X - m_Width / 2 * m_ZoomValue)
             m_Base.Y = CSng(mM0_graf.Y - m_Height / 2 * m_ZoomValue)
+            SetScale()
+            RaiseEvent Change()
         End If
     End Sub
 

@@ -61,8 +61,8 @@ Public Class DrawingTests
 
     <Fact> Public Sub DimensionalLineTextFollowsSecondaryUnitPortrayalAndAlignment()
         Dim S As New Scene
-        Dim Lines(3) As vp_Dimensional_Line
-        For i As Integer = 0 To 3
+        Dim Lines(4) As vp_Dimensional_Line
+        For i As Integer = 0 To 4
             Lines(i) = New vp_Dimensional_Line(S.VP) : S.Pic.Add(Lines(i))
         Next
         S.VP.SecondaryLMeasure = vp_Viewport.eLongMeasure.e_MM : Lines(0).SetValue(0, 0, 1234, 0, "A")
@@ -70,10 +70,13 @@ Public Class DrawingTests
         S.VP.SecondaryLMeasure = vp_Viewport.eLongMeasure.e_M : Lines(2).SetValue(0, 4000, 1234, 4000, "C")
         S.VP.TextPortrayal = vp_Viewport.eTextPortrayal.Text
         Lines(3).SetValue(5000, 0, 6000, 0, "Span", vp_DimensionalObject.DL_TextAlign.eDLText_Left, vp_DimensionalObject.DL_Typ.eDLTyp_LeftOpen)
+        Lines(4).SetValue(5500, 1500, 4500, 2500, "Up")
         Dim Entities = ExportDxf(S.Pic)
 
-        Assert.Equal(New String() {"1234", "123.4", "1.23", "Span"}, Texts(Entities).ToArray())
-        Dim Span = Entities.Last(Function(E) E("0") = "TEXT")
+        Assert.Equal(New String() {"1234", "123.4", "1.23", "Span", "Up"}, Texts(Entities).ToArray())
+        ' A line at 135 degrees has its text turned over, to 315, so it does not stand on its head.
+        Assert.Equal(315, Num(Entities.Last(Function(E) E("0") = "TEXT")("50")), 3)
+        Dim Span = Entities.Last(Function(E) E("0") = "TEXT" AndAlso E("1") = "Span")
         Assert.Equal("2", Span("72")) : Assert.Equal(5000, Num(Span("11")), 3)
         ' An extension line stands upright at the start of the standard dimension; the left-open
         ' one has none there.
@@ -167,9 +170,12 @@ Public Class DrawingTests
     <Fact> Public Sub BlackWhiteDrawsGreyAndFaxFillsWhite()
         Dim S As New Scene
         Dim R As New vp_Rectangle(S.VP) : R.SetValue(0, 0, 100, 100) : R.FillColor = Color.Red : S.Pic.Add(R)
+        Dim T As New vp_Text(S.VP) : T.SetValue(10, 80, "Red") : T.Color = Color.Red : S.Pic.Add(T)
         S.VP.ColorBlackWhite = True
         S.Show()
         Assert.Equal(Color.FromArgb(76, 76, 76).ToArgb, S.Bmp.GetPixel(100, 100).ToArgb)
+        Dim Grey = Function(C As Color) C.R = C.G And C.G = C.B
+        Assert.True(Enumerable.Range(0, 200 * 200).All(Function(i) Grey(S.Bmp.GetPixel(i Mod 200, i \ 200))))
         S.VP.ColorBlackWhite = False : S.VP.OptimizedForFax = True
         S.VP.Refresh()
         Assert.Equal(Color.White.ToArgb, S.Bmp.GetPixel(100, 100).ToArgb)

@@ -55,6 +55,22 @@ Public Class ViewportTests
         Assert.Equal(3 * 500, S.Scale(), 1)
     End Sub
 
+    <Fact> Public Sub AResizeWhileZoomedRedrawsAtTheKeptScaleInAnyView()
+        Dim S As New Scene
+        Dim L As New vp_Line(S.VP) : L.SetValue(0, 0, 2000, 1000) : S.Pic.Add(L)
+        Dim Blank = Sub() Graphics.FromImage(S.Bmp).Clear(Color.White)
+        S.Show() : S.VP.ZoomPlus() : Blank()
+        S.Box.Size = New Size(220, 220)
+        Assert.Equal(0.09 * 4 / 3, S.Scale(), 4)
+        Assert.True(S.Ink(S.Screen(1000, 500).X, S.Screen(1000, 500).Y))
+
+        S.VP.AddView(New MyPointF With {.X = 1000, .Y = 500}, New MyPointF With {.X = 2000, .Y = 1000})
+        S.VP.SetView(1) : S.Show() : S.VP.ZoomPlus() : Blank()
+        S.Box.Size = New Size(240, 240)
+        Assert.Equal(0.22 * 4 / 3, S.Scale(), 4)
+        Assert.True(S.Ink(S.Screen(1500, 750).X, S.Screen(1500, 750).Y))
+    End Sub
+
     <Fact> Public Sub KeysOnThePictureBoxActOnce()
         Dim S As Scene = Square()
         S.Box.PressKey(Keys.Add) : Assert.Equal(1.8 * 4 / 3, S.Scale(), 3)
