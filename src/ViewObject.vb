@@ -484,8 +484,6 @@ End Class
     Private mMidAnglePoint As vp_Point
     Private mEndAnglePoint As vp_Point
     Private _Radius As Double
-    Private _StartAngle As Double
-    Private _EndAngle As Double
 
     Public ReadOnly Property MPoint() As vp_Point
         Get
@@ -512,8 +510,7 @@ End Class
 
     Public Sub SetValue(ByVal X As Double, ByVal Y As Double, ByVal r As Double, _
                     ByVal StartAngle As Double, ByVal EndAngle As Double)
-        mMPoint.X = X : mMPoint.Y = Y : _Radius = r : _StartAngle = StartAngle
-        _EndAngle = EndAngle
+        mMPoint.X = X : mMPoint.Y = Y : _Radius = r
         mStartAnglePoint = New vp_Point(X + r, Y)
         Geo.DrivePoint_DEG(mStartAnglePoint, mMPoint, StartAngle)
         mMidAnglePoint = New vp_Point(X + r, Y)
