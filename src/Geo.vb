@@ -41,11 +41,12 @@ Public Class Geo
         Dim z As Double = Math.Sqrt(Math.Pow(PA1.X, 2) + Math.Pow(PA1.Y, 2)) * Math.Sqrt(Math.Pow(PA2.X, 2) + Math.Pow(PA2.Y, 2))
 
         ' If P1 or P2 coincides with P0, the product of the lengths is zero and 0 is returned
-        ' instead of dividing by zero.
+        ' instead of dividing by zero. Rounding can push the cosine of rays on one line just past
+        ' 1 or -1, so it is kept within them.
         If z = 0 Then
             Return 0.0
         Else
-            Return Math.Acos((PA1.X * PA2.X + PA1.Y * PA2.Y) / z) / Math.PI * 180
+            Return Math.Acos(Math.Max(-1.0, Math.Min(1.0, (PA1.X * PA2.X + PA1.Y * PA2.Y) / z))) / Math.PI * 180
         End If
     End Function
 
@@ -215,7 +216,7 @@ Public Class Geo
             b = Y22 - Y21
 
             ' The cross product of the two direction vectors is near zero for parallel lines, and
-            ' then no intersection is computed.
+            ' then Nothing is returned.
             If Math.Abs(a * (Y12 - Y11) - b * (X12 - X11)) > 0.0001 Then
                 Q = (b * (X11 - X21) - a * (Y11 - Y21)) / (a * (Y12 - Y11) - b * (X12 - X11))
                 Xc = X11 + Q * (X12 - X11)
@@ -242,6 +243,8 @@ Public Class Geo
                         Return Nothing
                     End If
                 End If
+            Else
+                Return Nothing
             End If
 
         Catch

@@ -284,8 +284,8 @@ End Class
         Dim K As Integer
         Dim Pt() As Drawing.PointF = New Drawing.PointF(mPoint.Count - 1) {}
         ' Fewer than three points cannot be filled as a polygon. An empty list gives an upper
-        ' bound of -1 and also leaves here.
-        If Pt.GetUpperBound(0) < 2 Then Exit Sub
+        ' bound of -1 and also leaves here, releasing the pen and brush.
+        If Pt.GetUpperBound(0) < 2 Then GPen.Dispose() : BrushSolid.Dispose() : Exit Sub
         GPen.DashStyle = LineStyle
         ' TransformPoint has to run before XDraw and YDraw are read.
         For K = 0 To Pt.GetUpperBound(0)

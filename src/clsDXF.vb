@@ -51,6 +51,7 @@ Public Class clsDXF
 
 
         Catch ex As Exception
+            FileClose(m_FileNum)
             MessageBox.Show(ex.Message)
             Return False
         End Try

@@ -35,7 +35,7 @@ Public Class vp_LineLoad
         Me.Add(_DLText)
         Dim Grid As Integer
         If StepLength <> 0 Then
-            Grid = CInt(L / StepLength) - 1
+            Grid = Math.Max(1, CInt(L / StepLength) - 1)
         Else
             Grid = 2
         End If

@@ -105,6 +105,7 @@ Public NotInheritable Class vp_Picture
         objG1 = System.Drawing.Graphics.FromImage(Viewport.UnderCover)
         objG1.Clear(m_BackColor)
         Draw(objG1)
+        objG1.Dispose()
         If Viewport.Cover IsNot Nothing Then Viewport.Cover.Refresh()
     End Sub
     '_______________________________________________________________________________________

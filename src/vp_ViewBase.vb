@@ -144,13 +144,16 @@ Public MustInherit Class vp_ViewBase
         Me.Viewport = Nothing
         Dim Stream As New MemoryStream
         Dim Formatter As New BinaryFormatter
-        Formatter.Serialize(Stream, Me)
+        Try
+            Formatter.Serialize(Stream, Me)
+        Finally
+            Me.Viewport = VP
+        End Try
         Stream.Seek(0, SeekOrigin.Begin)
         Clone = CType(Formatter.Deserialize(Stream), vp_ViewBase)
         ' Assigning through the property lets overrides such as vp_Text register their viewport
         ' event handlers on the copy.
         Clone.Viewport = VP
-        Me.Viewport = VP
 
         Stream.Close()
     End Function

@@ -276,9 +276,9 @@ Public Class vp_Viewport
                 m_Cover.Cursor = System.Windows.Forms.Cursors.Cross
             Else
                 With m_Cover.CreateGraphics
-                    ' Repaints the stored bitmap over the control to erase any rubber band;
-                    ' m_UnderCover must be set.
-                    .DrawImage(m_UnderCover, 0, 0, New System.Drawing.Rectangle(0, 0, m_Cover.Width, m_Cover.Height), System.Drawing.GraphicsUnit.Pixel)
+                    ' Repaints the stored bitmap, where there is one, over the control to erase
+                    ' any rubber band.
+                    If m_UnderCover IsNot Nothing Then .DrawImage(m_UnderCover, 0, 0, New System.Drawing.Rectangle(0, 0, m_Cover.Width, m_Cover.Height), System.Drawing.GraphicsUnit.Pixel)
                     .Dispose()
                 End With
                 m_Cover.Cursor = Cursors.Default
@@ -781,6 +781,7 @@ Public Class vp_Viewport
                 m_Cover.Image.Save(FileName, ImageFormat)
             End If
         End If
+        bmpTemp.Dispose()
     End Sub
 
 #Region " Big methods to convert between different units "
@@ -855,9 +856,9 @@ Public Class vp_Viewport
             dyFrame = Math.Min(m_MouseStart.Y, e.Y)
             DrawFrame = m_Cover.CreateGraphics
             Frame = New Rectangle(0, 0, m_Cover.Width, m_Cover.Height)
-            ' The stored bitmap is redrawn first to erase the previous rubber band. The new
-            ' rectangle is then drawn from whichever corner is upper-left.
-            DrawFrame.DrawImage(m_UnderCover, 0, 0, Frame, GraphicsUnit.Pixel)
+            ' The stored bitmap, where there is one, is redrawn first to erase the previous rubber
+            ' band. The new rectangle is then drawn from whichever corner is upper-left.
+            If m_UnderCover IsNot Nothing Then DrawFrame.DrawImage(m_UnderCover, 0, 0, Frame, GraphicsUnit.Pixel)
             DrawFrame.Dispose()
             gCover = m_Cover.CreateGraphics
             PenBlack = New Pen(Color.Black)
@@ -908,7 +909,7 @@ Public Class vp_Viewport
     End Sub
 
     Private Sub m_Cover_Paint(ByVal sender As System.Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles m_Cover.Paint
-        e.Graphics.DrawImage(m_UnderCover, 0, 0, New Rectangle(0, 0, m_Cover.Width, m_Cover.Height), GraphicsUnit.Pixel)
+        If m_UnderCover IsNot Nothing Then e.Graphics.DrawImage(m_UnderCover, 0, 0, New Rectangle(0, 0, m_Cover.Width, m_Cover.Height), GraphicsUnit.Pixel)
     End Sub
 
     Private Sub m_Cover_Resize(ByVal sender As Object, ByVal e As System.EventArgs) Handles m_Cover.Resize

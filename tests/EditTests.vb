@@ -103,6 +103,9 @@ Public Class EditTests
         Assert.Equal(5, Geo.Distance(1, 1, 4, 5))
         Assert.Equal(90, New Geo().AngleBetweenThreePoints_DEG(New vp_Point(1, 1), New vp_Point(2, 1), New vp_Point(1, 3)), 6)
         Assert.Equal(0, New Geo().AngleBetweenThreePoints_DEG(New vp_Point(1, 1), New vp_Point(1, 1), New vp_Point(1, 3)))
+        ' Rays on one line, whose cosine rounds just past one.
+        Assert.Equal(0, New Geo().AngleBetweenThreePoints_DEG(New vp_Point(0, 0), New vp_Point(0.1, 0.7), New vp_Point(0.2, 1.4)))
+        Assert.Equal(180, New Geo().AngleBetweenThreePoints_DEG(New vp_Point(0, 0), New vp_Point(0.1, 0.7), New vp_Point(-0.2, -1.4)))
 
         Dim F As New PointF(1, 0)
         Geo.DrivePoint_RAD(F, New PointF(0, 0), Math.PI / 2)
@@ -122,6 +125,7 @@ Public Class EditTests
         Assert.Null(Geo.CutLines(New vp_Point(0, 0), New vp_Point(1, 1), New vp_Point(0, 10), New vp_Point(10, 0), True, False))
         Assert.Null(Geo.CutLines(0, 0, 10, 10, 0, 10, 4, 6, False, True))
         Assert.NotNull(Geo.CutLines(0, 0, 10, 10, 0, 10, 6, 4, False, True))
+        Assert.Null(Geo.CutLines(New vp_Point(0, 0), New vp_Point(10, 10), New vp_Point(0, 5), New vp_Point(10, 15)))
 
         Assert.Equal(10, Geo.Interpolation(0, 0, 10, 20, 5))
         Assert.Equal(0, Geo.Interpolation(3, 7, 3, 9, 3))

@@ -20,6 +20,12 @@ Public Class TestBox
         OnMouseUp(New MouseEventArgs(Button, 1, CInt(X), CInt(Y), 0))
     End Sub
 
+    Public Sub PaintNow()
+        Using G As Graphics = CreateGraphics()
+            OnPaint(New PaintEventArgs(G, ClientRectangle))
+        End Using
+    End Sub
+
     Public Sub Wheel(ByVal X As Integer, ByVal Y As Integer, ByVal Delta As Integer)
         OnMouseWheel(New MouseEventArgs(MouseButtons.None, 0, X, Y, Delta))
     End Sub

@@ -85,6 +85,19 @@ Public Class ViewportTests
         Assert.Equal(1.8 * 0.8, S.Scale(), 3)
     End Sub
 
+    <Fact> Public Sub ABoxWithoutABitmapPaintsAndZoomsByWindow()
+        Dim S As New Scene
+        S.VP.SetPictureControls(S.Box)
+        Dim L As New vp_Line(S.VP) : L.SetValue(0, 0, 100, 100) : S.Pic.Add(L)
+        S.Show()
+        S.Box.PaintNow()
+        S.VP.ZoomWindow = True
+        S.Box.MouseDownAt(MouseButtons.Left, 10, 10)
+        S.Box.MouseMoveTo(MouseButtons.Left, 60, 60)
+        S.Box.PressKey(Keys.Escape)
+        Assert.False(S.VP.ZoomWindow)
+    End Sub
+
     <Fact> Public Sub ClickOnARegisteredObjectHandsItsIDToTheCaller()
         Dim S As New Scene
         Dim Handler As New ClickRecorder
