@@ -754,6 +754,7 @@ Public Class vp_Viewport
                 .Dispose()
             End With
         Else
+            bmpTemp.Dispose()
             If m_Cover.Image IsNot Nothing Then
                 Clipboard.SetDataObject(CType(m_Cover.Image, Object), True)
             End If
