@@ -744,8 +744,8 @@ Public Class vp_Viewport
         If m_Cover Is Nothing Then Return
 
         ' Copy the image and all the graphics.
-        bmpTemp = New Bitmap(m_Cover.Width, m_Cover.Height)
         If m_UnderCover IsNot Nothing Then
+            bmpTemp = New Bitmap(m_Cover.Width, m_Cover.Height)
             With Graphics.FromImage(bmpTemp)
                 .DrawImage(m_UnderCover, 0, 0)
                 ' Passing True keeps the bitmap on the clipboard after the application exits. The
@@ -754,7 +754,6 @@ Public Class vp_Viewport
                 .Dispose()
             End With
         Else
-            bmpTemp.Dispose()
             If m_Cover.Image IsNot Nothing Then
                 Clipboard.SetDataObject(CType(m_Cover.Image, Object), True)
             End If
