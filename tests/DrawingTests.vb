@@ -1,6 +1,5 @@
 ''' <summary>
-''' Jobs 1, 2, 10 and 11: objects drawn into the viewport's bitmap, dimension objects, fonts and
-''' colour modes.
+''' Objects drawn into the viewport's bitmap, dimension objects, fonts and colour modes.
 ''' </summary>
 Public Class DrawingTests
 

@@ -1,5 +1,5 @@
 ''' <summary>
-''' Jobs 8 and 13: editing objects, groups and the whole picture, and the geometry beneath.
+''' Editing objects, groups and the whole picture, and the geometry beneath.
 ''' </summary>
 Public Class EditTests
 

@@ -1,5 +1,5 @@
 ''' <summary>
-''' Jobs 5, 6 and 7: DXF, image files and printing.
+''' DXF, image files and printing.
 ''' </summary>
 Public Class ExportTests
 

@@ -1,5 +1,5 @@
 ''' <summary>
-''' Jobs 3, 4, 9 and 12: zoom and pan, click and hover, units, views and coordinates.
+''' Zoom and pan, click and hover, units, views and coordinates.
 ''' </summary>
 Public Class ViewportTests
 
