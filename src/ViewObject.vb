@@ -56,9 +56,9 @@ End Class
         Viewport.TransformPoint(mEndPoint)
         Dim Rect As New Drawing.RectangleF
         ' Min and Abs draw the same rectangle after Drive or Mirror has swapped the corners.
-        Rect.Width = CSng(Math.Abs(mEndPoint.XDraw - mStartPoint.XDraw))
-        Rect.Height = CSng(Math.Abs(mEndPoint.YDraw - mStartPoint.YDraw))
-        Rect.X = CSng(Math.Min(mStartPoint.XDraw, mEndPoint.XDraw)) : Rect.Y = CSng(Math.Min(mStartPoint.YDraw, mEndPoint.YDraw))
+        Rect.Width = Math.Abs(mEndPoint.XDraw - mStartPoint.XDraw)
+        Rect.Height = Math.Abs(mEndPoint.YDraw - mStartPoint.YDraw)
+        Rect.X = Math.Min(mStartPoint.XDraw, mEndPoint.XDraw) : Rect.Y = Math.Min(mStartPoint.YDraw, mEndPoint.YDraw)
         objG.FillRectangle(BrushSolid, Rect)
         objG.DrawRectangle(GPen, Rect.X, Rect.Y, Rect.Width, Rect.Height)
         ' Pens and brushes hold GDI handles, so they are released after every draw.
@@ -290,7 +290,7 @@ End Class
         ' TransformPoint has to run before XDraw and YDraw are read.
         For K = 0 To Pt.GetUpperBound(0)
             Viewport.TransformPoint(Me.Point(K))
-            Pt(K) = New Drawing.PointF(CSng(Point(K).XDraw), CSng(Point(K).YDraw))
+            Pt(K) = New Drawing.PointF(Point(K).XDraw, Point(K).YDraw)
         Next
         objG.FillPolygon(BrushSolid, Pt)
         objG.DrawPolygon(GPen, Pt)
@@ -416,7 +416,7 @@ End Class
         Viewport.TransformPoint(mRadiusPoint)
         ' The screen radius is the Y distance between the centre and the top point. It is used
         ' for both axes, so the figure is drawn as a circle.
-        Dim DrawRect As Drawing.RectangleF = New Drawing.RectangleF(CSng(mMPoint.XDraw - (mMPoint.YDraw - mRadiusPoint.YDraw)), CSng(mMPoint.YDraw - (mMPoint.YDraw - mRadiusPoint.YDraw)), 2.0F * CSng(mMPoint.YDraw - mRadiusPoint.YDraw), 2.0F * CSng(mMPoint.YDraw - mRadiusPoint.YDraw))
+        Dim DrawRect As Drawing.RectangleF = New Drawing.RectangleF(mMPoint.XDraw - (mMPoint.YDraw - mRadiusPoint.YDraw), mMPoint.YDraw - (mMPoint.YDraw - mRadiusPoint.YDraw), 2.0F * (mMPoint.YDraw - mRadiusPoint.YDraw), 2.0F * (mMPoint.YDraw - mRadiusPoint.YDraw))
         objG.FillEllipse(BrushSolid, DrawRect)
         objG.DrawEllipse(GPen, DrawRect)
         GPen.Dispose() : BrushSolid.Dispose()
@@ -539,7 +539,7 @@ End Class
         If EndAngle > StartAngle Then StartAngle += 360.0
         Viewport.TransformPoint(mMPoint)
         Viewport.TransformPoint(mRadiusPoint)
-        Dim DrawRect As Drawing.RectangleF = New Drawing.RectangleF(CSng(mMPoint.XDraw - (mMPoint.YDraw - mRadiusPoint.YDraw)), CSng(mMPoint.YDraw - (mMPoint.YDraw - mRadiusPoint.YDraw)), 2.0F * CSng(mMPoint.YDraw - mRadiusPoint.YDraw), 2.0F * CSng(mMPoint.YDraw - mRadiusPoint.YDraw))
+        Dim DrawRect As Drawing.RectangleF = New Drawing.RectangleF(mMPoint.XDraw - (mMPoint.YDraw - mRadiusPoint.YDraw), mMPoint.YDraw - (mMPoint.YDraw - mRadiusPoint.YDraw), 2.0F * (mMPoint.YDraw - mRadiusPoint.YDraw), 2.0F * (mMPoint.YDraw - mRadiusPoint.YDraw))
         objG.DrawArc(GPen, DrawRect, CSng(StartAngle), CSng(EndAngle - StartAngle))
         GPen.Dispose()
     End Sub
@@ -795,20 +795,20 @@ End Class
         ' width and height.
         For i As Integer = 0 To m_ObjList.Count - 1
             If m_ObjList.Item(i).Visible Then
-                MinP.X = CSng(m_ObjList.Item(i).Bounds.X)
-                MinP.Y = CSng(m_ObjList.Item(i).Bounds.Y)
-                MaxP.X = CSng(m_ObjList.Item(i).Bounds.X)
-                MaxP.Y = CSng(m_ObjList.Item(i).Bounds.Y)
+                MinP.X = m_ObjList.Item(i).Bounds.X
+                MinP.Y = m_ObjList.Item(i).Bounds.Y
+                MaxP.X = m_ObjList.Item(i).Bounds.X
+                MaxP.Y = m_ObjList.Item(i).Bounds.Y
                 Exit For
             End If
         Next
 
         For i As Integer = 0 To m_ObjList.Count - 1
             If m_ObjList.Item(i).Visible Then
-                MinP.X = CSng(Math.Min(MinP.X, m_ObjList.Item(i).Bounds.X))
-                MaxP.X = CSng(Math.Max(MaxP.X, ((m_ObjList.Item(i).Bounds.X) + (m_ObjList.Item(i).Bounds.Width))))
-                MinP.Y = CSng(Math.Min(MinP.Y, m_ObjList.Item(i).Bounds.Y))
-                MaxP.Y = CSng(Math.Max(MaxP.Y, ((m_ObjList.Item(i).Bounds.Y) + (m_ObjList.Item(i).Bounds.Height))))
+                MinP.X = Math.Min(MinP.X, m_ObjList.Item(i).Bounds.X)
+                MaxP.X = Math.Max(MaxP.X, ((m_ObjList.Item(i).Bounds.X) + (m_ObjList.Item(i).Bounds.Width)))
+                MinP.Y = Math.Min(MinP.Y, m_ObjList.Item(i).Bounds.Y)
+                MaxP.Y = Math.Max(MaxP.Y, ((m_ObjList.Item(i).Bounds.Y) + (m_ObjList.Item(i).Bounds.Height)))
             End If
         Next
 

@@ -750,12 +750,12 @@ Public Class vp_Viewport
                 .DrawImage(m_UnderCover, 0, 0)
                 ' Passing True keeps the bitmap on the clipboard after the application exits. The
                 ' stored bitmap is drawn unscaled at 0,0 into a bitmap the size of the control.
-                Clipboard.SetDataObject(CType(bmpTemp, Object), True)
+                Clipboard.SetDataObject(bmpTemp, True)
                 .Dispose()
             End With
         Else
             If m_Cover.Image IsNot Nothing Then
-                Clipboard.SetDataObject(CType(m_Cover.Image, Object), True)
+                Clipboard.SetDataObject(m_Cover.Image, True)
             End If
         End If
     End Sub
