@@ -66,8 +66,7 @@ Public NotInheritable Class vp_Picture
         ' again afterwards.
         objG.PageUnit = GraphicsUnit.Millimeter
         objG.PageScale = 1
-        Dim RectF1 As New System.Drawing.RectangleF()
-        RectF1 = objG.VisibleClipBounds
+        Dim RectF1 As System.Drawing.RectangleF = objG.VisibleClipBounds
         objG.SetClip(Printer.MarginBounds)
         mViewPort.StartDoc(Printer)
         Draw(objG)

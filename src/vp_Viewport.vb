@@ -568,10 +568,6 @@ Public Class vp_Viewport
 
     'Grafik im Fenster positionieren !!! / Nur zu Beginn; alles neu !!!
     Public Sub Size(ByVal BaseX As Single, ByVal BaseY As Single, ByVal Width As Single, ByVal Height As Single, ByVal Refresh As Boolean)
-        Dim tmpPointF() As PointF
-        tmpPointF = New PointF(0) {}
-        tmpPointF(0) = New PointF(Width, Height)
-
         m_Base.X = BaseX
         m_Base.Y = BaseY
         ' ZoomAll and Reset return to this base.
