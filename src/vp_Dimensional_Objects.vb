@@ -72,7 +72,7 @@ Public MustInherit Class vp_DimensionalObject
         SetMLDimension()
         _DLText = New vp_Text
         Add(_DLText)
-        _DLText.DXFColor = 7
+        _DLText.DXFColor = clsDXF.DXF_Weiss
     End Sub
     '_______________________________________________________________________________________
     Protected Sub SetMLDimension()
@@ -116,7 +116,7 @@ End Class
                 Linie(K) = New vp_Line
                 Add(Linie(K))
                 Linie(K).LineColor = Color.Red
-                Linie(K).DXFColor = 1
+                Linie(K).DXFColor = clsDXF.DXF_Rot
             Next
         End Sub
         '_______________________________________________________________________________________
@@ -387,12 +387,12 @@ End Class
                 Linie(K) = New vp_Line
                 Add(Linie(K))
                 Linie(K).LineColor = Color.Red
-                Linie(K).DXFColor = 1
+                Linie(K).DXFColor = clsDXF.DXF_Rot
             Next
             ArcSweep = New vp_Arc
             Add(ArcSweep)
             ArcSweep.LineColor = Color.Red
-            ArcSweep.DXFColor = 1
+            ArcSweep.DXFColor = clsDXF.DXF_Rot
         End Sub
         '_______________________________________________________________________________________
         Public Sub SetValue(ByVal P0 As vp_Point, ByVal PStart As vp_Point, ByVal PEnd As vp_Point, ByVal BaseDistance As Double, ByVal Text As String)
@@ -535,11 +535,11 @@ Public Class vp_Arrow
             _Line(k) = New vp_Line
             Add(_Line(k))
             _Line(k).LineColor = Color.Blue
-            _Line(k).DXFColor = 5
+            _Line(k).DXFColor = clsDXF.DXF_blau
         Next
         _DLText = New vp_Text
         Add(_DLText)
-        _DLText.DXFColor = 7
+        _DLText.DXFColor = clsDXF.DXF_Weiss
     End Sub
     '_______________________________________________________________________________________
     Public Sub SetValue(ByVal AX As Double, ByVal AY As Double, ByVal Lenght As Double, ByVal Angle As Double, ByVal Text As String, ByVal Number1 As Double, ByVal Number2 As Double)

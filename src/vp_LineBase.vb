@@ -14,7 +14,7 @@ Public MustInherit Class vp_LineBase
     ''' </summary>
     Private mLineStyle As Drawing.Drawing2D.DashStyle
     Private mLineWidth As New cLineWith
-    Private mDXFColor As Byte = 7 'DXF Farb-Byte
+    Private mDXFColor As Byte = clsDXF.DXF_Weiss 'DXF Farb-Byte
     ''' <summary>
     ''' Alpha used when drawing; 255 is opaque.
     ''' </summary>

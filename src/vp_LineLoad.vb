@@ -14,7 +14,7 @@ Public Class vp_LineLoad
         MyBase.New(_Viewport)
         _Poly = New vp_RectangleP : Me.Add(_Poly)
         _DLText = New vp_Text : Me.Add(_DLText)
-        _DLText.DXFColor = 7
+        _DLText.DXFColor = clsDXF.DXF_Weiss
     End Sub
     Public Sub SetValue(ByVal x0 As Double, ByVal y0 As Double, _
                         ByVal lenght As Double, _
@@ -41,19 +41,19 @@ Public Class vp_LineLoad
         End If
         StepLength = L / Grid
         _Poly.SetValueC(x0, y0, L, height)
-        _Poly.LineColor = Color.Blue : _Poly.DXFColor = 5
+        _Poly.LineColor = Color.Blue : _Poly.DXFColor = clsDXF.DXF_blau
         Dim startX As Double
         startX = x0
         ' Draws Grid+1 arrowheads from x0 to x0+L. Only interior ones get a shaft because the
         ' frame sides serve as the end shafts.
         For i = 0 To Grid
             If i <> 0 And i <> Grid Then
-                Dim L4 As New vp_Line : Me.Add(L4) : L4.LineColor = Color.Blue : L4.DXFColor = 5
+                Dim L4 As New vp_Line : Me.Add(L4) : L4.LineColor = Color.Blue : L4.DXFColor = clsDXF.DXF_blau
                 L4.SetValue(startX, y0, startX, y0 + height)
             End If
 
-            Dim L3 As New vp_Line : Me.Add(L3) : L3.LineColor = Color.Blue : L3.DXFColor = 5
-            Dim L2 As New vp_Line : Me.Add(L2) : L2.LineColor = Color.Blue : L2.DXFColor = 5
+            Dim L3 As New vp_Line : Me.Add(L3) : L3.LineColor = Color.Blue : L3.DXFColor = clsDXF.DXF_blau
+            Dim L2 As New vp_Line : Me.Add(L2) : L2.LineColor = Color.Blue : L2.DXFColor = clsDXF.DXF_blau
             L3.SetValue(startX, y0, startX - dx, y0 + 2.0 * dx)
             L2.SetValue(startX, y0, startX + dx, y0 + 2.0 * dx)
             startX = startX + StepLength

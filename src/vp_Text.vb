@@ -12,7 +12,7 @@ Public NotInheritable Class vp_Text
     Private _InsertPoint As New vp_Point(0, 0)
     Private _Text As String = String.Empty
     Private _Font As New Font("Arial", 8)
-    Private _DXFColor As Byte = 7
+    Private _DXFColor As Byte = clsDXF.DXF_Weiss
 
     Private _Color As Color = Color.Black
 
