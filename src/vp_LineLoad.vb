@@ -20,7 +20,7 @@ Public Class vp_LineLoad
                         ByVal lenght As Double, _
                         ByVal height As Double, ByVal Angle As Double, _
                         ByVal Text As String, ByVal Number1 As Double, ByVal Number2 As Double)
-        Dim vb_Code As String
+        Dim lt As String
         Dim i As Integer
         Dim L As Double = Math.Abs(lenght)
         ' Target arrow spacing is three quarters of the height, and arrowheads are a tenth of the
@@ -61,14 +61,14 @@ Public Class vp_LineLoad
         _Text_String = Text
         _Text_Number = String.Format("{0} / {1}", Number1.ToString("N1"), Number2.ToString("N1"))
         If Viewport.TextPortrayal = vp_Viewport.eTextPortrayal.Number Then
-            vb_Code = Me._Text_Number
+            lt = Me._Text_Number
             ' In number mode the label is hidden when both values are zero.
             Me._DLText.Visible = (Number1 <> 0 Or Number2 <> 0)
         Else
             Me._DLText.Visible = True
-            vb_Code = Me._Text_String
+            lt = Me._Text_String
         End If
-        _DLText.SetValue((_Poly(0).X + _Poly(1).X) / 2, _Poly(2).Y, vb_Code, Me.Viewport.Font)
+        _DLText.SetValue((_Poly(0).X + _Poly(1).X) / 2, _Poly(2).Y, lt, Me.Viewport.Font)
         _DLText.Angle_DEG = Angle : _DLText.HorizontalAlignment = StringAlignment.Center
         ' The base Drive is called so the label angle, already set above, is not rotated a second
         ' time by the override.
