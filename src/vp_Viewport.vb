@@ -763,8 +763,8 @@ Public Class vp_Viewport
         If m_Cover Is Nothing Then Return
 
         ' Save the image and all the graphics.
-        bmpTemp = New Bitmap(m_Cover.Width, m_Cover.Height)
         If m_UnderCover IsNot Nothing Then
+            bmpTemp = New Bitmap(m_Cover.Width, m_Cover.Height)
             With Graphics.FromImage(bmpTemp)
                 .DrawImage(m_UnderCover, 0, 0)
                 ' Built the same way as in CopyToClipboard, so the file has the control's pixel
@@ -772,12 +772,12 @@ Public Class vp_Viewport
                 bmpTemp.Save(FileName, ImageFormat)
                 .Dispose()
             End With
+            bmpTemp.Dispose()
         Else
             If m_Cover.Image IsNot Nothing Then
                 m_Cover.Image.Save(FileName, ImageFormat)
             End If
         End If
-        bmpTemp.Dispose()
     End Sub
 
 #Region " Big methods to convert between different units "
